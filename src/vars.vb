@@ -15,6 +15,7 @@ Module vars
     Public fichier As String = "", max As Integer = 5, ligne1 As Integer
     Public fiches As Integer = 0, champOrdre As String = "", datedern As String = ""
     Public ipadr As String = "", versite As String = "", type_lic As String = ""
+    Public serveur As String = If(Environment.GetEnvironmentVariable("PROBASE_SERVER"), "mysql.example")
     ''' <summary>
     ''' licence is a String, so assigning True or False stores the text "True" or "False".
     ''' </summary>
@@ -27,7 +28,7 @@ Module vars
 
             If conn.State = ConnectionState.Closed Then
 
-                conn.ConnectionString = "DATABASE=app_database;" & "SERVER=mysql.example;" & "uid=app_user;password=YOUR_PASSWORD"
+                conn.ConnectionString = "DATABASE=app_database;" & "SERVER=" & serveur & ";" & "uid=app_user;password=YOUR_PASSWORD"
                 conn.Open()
 
             End If
@@ -57,7 +58,7 @@ Module vars
 
             If conn2.State = ConnectionState.Closed Then
 
-                conn2.ConnectionString = "DATABASE=app_database;" & "SERVER=mysql.example;" & "uid=app_user;password=YOUR_PASSWORD"
+                conn2.ConnectionString = "DATABASE=app_database;" & "SERVER=" & serveur & ";" & "uid=app_user;password=YOUR_PASSWORD"
                 conn2.Open()
 
             End If
