@@ -1,6 +1,3 @@
-Imports MySql.Data.MySqlClient
-Imports Xunit
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Module Db

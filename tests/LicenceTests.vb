@@ -1,5 +1,3 @@
-Imports Xunit
-
 Public Class LicenceTests
     Private ReadOnly form As Form1 = Global.ProBase.My.MyProject.Forms.Form1
 

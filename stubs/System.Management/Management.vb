@@ -1,7 +1,6 @@
 ' Stand-in for Windows' WMI (System.Management), which this machine lacks. It holds only the
 ' members that src/nsProcessorID/CPUId.vb calls. Win32_Processor.processorId and
 ' Win32_OperatingSystem.SerialNumber both read this machine's /etc/machine-id.
-Imports System.Collections.Generic
 
 Namespace System.Management
 
