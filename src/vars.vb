@@ -200,7 +200,7 @@ Module vars
     End Sub
 
     ''' <summary>
-    ''' There is no Try here, so a failed connection or query raises to the caller.
+    ''' A failed connection or query raises to the caller, once the connection is closed.
     ''' </summary>
     Public Sub verver()
         Dim str As String = "", cmd As String = ""
@@ -216,17 +216,20 @@ Module vars
         End With
 
         cmd = "SELECT message FROM messages WHERE logiciel LIKE 'PROBASE'"
-        With commande
-            .Connection = conn
-            .CommandType = CommandType.Text
-            .CommandText = cmd
-            str = .ExecuteScalar
-        End With
+        Try
+            With commande
+                .Connection = conn
+                .CommandType = CommandType.Text
+                .CommandText = cmd
+                str = .ExecuteScalar
+            End With
 
-        ' This keeps the first match, such as "3.12.4" from "version 3.12.4 disponible". No match
-        ' gives an empty string, and a query that returns no row makes Match throw.
-        versite = System.Text.RegularExpressions.Regex.Match(str, "[0-9][.]([0-9]{1,2})[.]([0-9]{1,2})").ToString() 'extrait version à partir d'un string!
-        DisconnectDatabase()
+            ' This keeps the first match, such as "3.12.4" from "version 3.12.4 disponible". No match
+            ' gives an empty string, and a query that returns no row makes Match throw.
+            versite = System.Text.RegularExpressions.Regex.Match(str, "[0-9]{1,2}[.]([0-9]{1,2})[.]([0-9]{1,2})").ToString() 'extrait version à partir d'un string!
+        Finally
+            DisconnectDatabase()
+        End Try
     End Sub
 
 
