@@ -203,7 +203,7 @@ Module vars
     ''' A failed connection or query raises to the caller, once the connection is closed.
     ''' </summary>
     Public Sub verver()
-        Dim str As String = "", cmd As String = ""
+        Dim str As String = ""
         Dim commande As New MySqlCommand
 
         ConnectDatabase()
@@ -215,12 +215,11 @@ Module vars
             .CommandType = CommandType.Text
         End With
 
-        cmd = "SELECT message FROM messages WHERE logiciel LIKE 'PROBASE'"
         Try
             With commande
                 .Connection = conn
                 .CommandType = CommandType.Text
-                .CommandText = cmd
+                .CommandText = "SELECT message FROM messages WHERE logiciel LIKE 'PROBASE'"
                 str = .ExecuteScalar
             End With
 
